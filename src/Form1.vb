@@ -225,4 +225,9 @@ Public Class Form1
 
     End Sub
 
+    ' Called once the sheet is read. Nothing in the files tells what it does, so it does nothing
+    ' and lets the load go on.
+    Private Sub oo()
+    End Sub
+
 End Class

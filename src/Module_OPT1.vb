@@ -151,7 +151,7 @@ Module Module_OPT1
                                 ' the filter valid.
                                 Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip='" & IIf(JK_Null(Row("_K7"), "").ToString.Trim() = "", "Paragon", pom_Nip_liczby).ToString.Replace(" ", "").Replace("-", "").Trim().Replace("'", "''") & "'")
                             Catch ex As Exception
-                                Kontrahent = Dodaj_KNT(Row, False, Form1.pom_TYP_PLIKU <> "CSV", CStr(Row("_K4") & "").ToString.Trim.Trim(), _Nip, CStr(Row("_K9") & "").ToString(), "", "", CStr(Row("_K4") & "").ToString)
+                                Kontrahent = Dodaj_KNT(Row, Form1.RadioButton_Nieokreslony.Checked, Form1.pom_TYP_PLIKU <> "CSV", CStr(Row("_K4") & "").ToString.Trim.Trim(), _Nip, CStr(Row("_K9") & "").ToString(), "", "", CStr(Row("_K4") & "").ToString)
 
                             End Try
 
