@@ -34,12 +34,12 @@ End Class
 Public Class Form_Opcje
     Inherits Panel
 
-    Public ListBox_Parametry As New ListBox With {.Location = New Point(6, 6), .Size = New Size(238, 134), .HorizontalScrollbar = True}
-    Public ComboBox_Wartosc As New ComboBox With {.Location = New Point(6, 146), .Size = New Size(238, 21)}
-    Public Button_Zapisz As New Button With {.Text = "Zapisz", .Location = New Point(6, 172), .Size = New Size(238, 24)}
+    Public ListBox_Parametry As New ListBox With {.Location = New Point(6, 6), .Size = New Size(318, 134), .HorizontalScrollbar = True}
+    Public ComboBox_Wartosc As New ComboBox With {.Location = New Point(6, 146), .Size = New Size(318, 21)}
+    Public Button_Zapisz As New Button With {.Text = "Zapisz", .Location = New Point(6, 172), .Size = New Size(318, 24)}
 
     Public Sub New()
-        Size = New Size(250, 202)
+        Size = New Size(330, 202)
         BorderStyle = BorderStyle.FixedSingle
         BackColor = SystemColors.Control
         Controls.AddRange({ListBox_Parametry, ComboBox_Wartosc, Button_Zapisz})

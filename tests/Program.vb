@@ -24,7 +24,8 @@ Module Program
 
     ''' <summary>
     ''' Runs a step that opens modal windows: a timer, firing inside each window's own loop, hands
-    ''' the first to the answer, and closes each. Returns the texts of the windows' labels.
+    ''' the first to the answer, and closes each. Returns the windows' titles and the texts of
+    ''' their labels.
     ''' </summary>
     Public Function Odpowiedz(ByVal krok As Action, Optional ByVal odpowiedz_na_okno As Action(Of Form) = Nothing) As String
         Dim teksty As New List(Of String)
@@ -34,6 +35,7 @@ Module Program
                                    Dim okno = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso Not zamkniete.Contains(f))
                                    If okno Is Nothing Then Return
                                    zamkniete.Add(okno)
+                                   teksty.Add(okno.Text)
                                    teksty.AddRange(okno.Controls.OfType(Of Label).Select(Function(l) l.Text))
                                    If odpowiedz_na_okno IsNot Nothing AndAlso zamkniete.Count = 1 Then odpowiedz_na_okno(okno)
                                    okno.Close()

@@ -16,7 +16,11 @@ Public Class WczytajTests
     End Sub
 
     <Fact>
-    Public Sub Brak_kolumny_daje_komunikat_a_import_zostaje_wylaczony()
+    Public Sub Nieudane_wczytanie_zostawia_import_wylaczony()
+        ' A cancelled dialog does nothing.
+        Assert.DoesNotContain("Błąd", Odpowiedz(Sub() Okno.Button_Wczytaj.PerformClick()))
+        Assert.False(Okno.Button_Zapisz.Enabled)
+        ' A header without a configured column gives the message.
         Dim komunikat = Wczytaj("bad.xlsx")
         Assert.Contains("fx rate", komunikat)
         Assert.False(Okno.Button_Zapisz.Enabled)
