@@ -188,15 +188,17 @@ Public Class Form1
                 Query += "   order by  "
                 Query += " [" & k5 & "] DESC"
 
-                Dim Connection As New System.Data.OleDb.OleDbConnection(ConnectionString)
-                Connection.Open()
-                Dim Command As New System.Data.OleDb.OleDbCommand(Query, Connection)
-                Dim Adapter As New System.Data.OleDb.OleDbDataAdapter(Command)
-                Adapter.Fill(_DataTable)
-                Adapter.Dispose()
-                Command.Dispose()
-                Connection.Close()
-                Connection.Dispose()
+                ' Using closes the connection, and with it the workbook, also when the query fails.
+                Using Connection As New System.Data.OleDb.OleDbConnection(ConnectionString)
+                    Connection.Open()
+                    Dim Command As New System.Data.OleDb.OleDbCommand(Query, Connection)
+                    Dim Adapter As New System.Data.OleDb.OleDbDataAdapter(Command)
+                    Adapter.Fill(_DataTable)
+                    Adapter.Dispose()
+                    Command.Dispose()
+                    Connection.Close()
+                    Connection.Dispose()
+                End Using
 
                 oo()
 

@@ -306,7 +306,7 @@ Module Module_OPT1
 
             Dim Drows As DataRow()
             If (Form1.CheckBox_GrupujParagon.Checked = True) Then
-                Drows = _DataTable.Select("[ns1:NrKontrahenta] is null")
+                Drows = _DataTable.Select("[_K7] is null")
             Else
                 Drows = _DataTable.Select
             End If
@@ -320,8 +320,8 @@ Module Module_OPT1
                 Form1.TSL_Status.Text = "(" & licznik & " z " & liczba & " ) Generuję zapisy VAT dla kontrahenta: " & IIf(JK_Null(Row("_K9"), "").ToString.Trim() = "", "Paragon", JK_Null(Row("_K9"), ""))
                 My.Application.DoEvents()
                 ' Empty net or VAT values count as 0. All selected rows are summed into one entry.
-                pom_pbase += CDbl(IIf(CStr(Row("_net_value") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Row("_net_value") & "").ToString.Replace(".", ",").Trim))
-                pom_vatvalue += CDbl(IIf(CStr(Row("_vat_value") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Row("_vat_value") & "").ToString.Replace(".", ",").Trim))
+                pom_pbase += CDbl(IIf(CStr(Row("_K10") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Row("_K10") & "").ToString.Replace(".", ",").Trim))
+                pom_vatvalue += CDbl(IIf(CStr(Row("_K11") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Row("_K11") & "").ToString.Replace(".", ",").Trim))
             Next
             Try
                 JK_OPT_Sesja = JK_OPT_Login.CreateSession
@@ -330,17 +330,17 @@ Module Module_OPT1
 
                 ' The customer and the name come from the first selected row. With no rows, this
                 ' fails and is logged by the catch below.
-                Dim Kontrahent As CDNHeal.Kontrahent = Dodaj_KNT(Nothing, False, Form1.pom_TYP_PLIKU <> "CSV", CStr(Drows(0)("_K4") & "").ToString.Trim.Trim(), "", CStr(IIf(CStr(Drows(0)("_K9") & "").ToString.Trim = "", CStr(Drows(0)("_K8") & "").ToString, CStr(Drows(0)("_K9") & "").ToString)), CStr(Drows(0)(20) & "").ToString, CStr(Drows(0)(21) & "").ToString, CStr(Drows(0)(18) & "").ToString())
+                Dim Kontrahent As CDNHeal.Kontrahent = Dodaj_KNT(Nothing, False, Form1.pom_TYP_PLIKU <> "CSV", CStr(Drows(0)("_K4") & "").ToString.Trim.Trim(), "", CStr(IIf(CStr(Drows(0)("_K9") & "").ToString.Trim = "", CStr(Drows(0)("_K8") & "").ToString, CStr(Drows(0)("_K9") & "").ToString)), "", "", CStr(Drows(0)("_K4") & "").ToString())
                 ' "Format(..., yyyy-MM-01)", then adding a month and subtracting a day, gives the
                 ' last day of the first row's month. The name therefore reads "Paragony z"
                 ' followed by that yyyy-MM.
-                Kontrahent.Nazwa1 = "Paragony z " & Format(CDate(Format(CDate(Drows(0)(1)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1), "yyyy-MM")
+                Kontrahent.Nazwa1 = "Paragony z " & Format(CDate(Format(CDate(Drows(0)("_K3")), "yyyy-MM-01")).AddMonths(+1).AddDays(-1), "yyyy-MM")
                 Kontrahent.Nazwa2 = ""
                 Kontrahent.Nazwa3 = ""
                 Kontrahent.Adres2 = ""
                 Vat1.Podmiot = Kontrahent
                 Vat1.NipE = Kontrahent.NipE
-                Vat1.Dokument = "Paragony z " & Format(CDate(Format(CDate(Drows(0)(1)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1), "yyyy-MM")
+                Vat1.Dokument = "Paragony z " & Format(CDate(Format(CDate(Drows(0)("_K3")), "yyyy-MM-01")).AddMonths(+1).AddDays(-1), "yyyy-MM")
 
 
                 Vat1.JPK_FA = 1
@@ -351,18 +351,18 @@ Module Module_OPT1
                 Form_Status_Dodaj_Opis("#S    Ustawiono rejestr: " & Vat1.Rejestr)
 
                 ' The entry is dated on the last day of the month of the first row's issue date.
-                Vat1.DataZap = CDate(Format(CDate(Mid(Drows(0)("ns1:DataWystawienia").ToString, 1, 10)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1)
-                Vat1.DataOpe = CDate(Format(CDate(Mid(Drows(0)("ns1:DataWystawienia").ToString, 1, 10)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1)
-                Vat1.DataWys = CDate(Format(CDate(Mid(Drows(0)("ns1:DataWystawienia").ToString, 1, 10)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1)
+                Vat1.DataZap = CDate(Format(CDate(Mid(Drows(0)("_K3").ToString, 1, 10)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1)
+                Vat1.DataOpe = CDate(Format(CDate(Mid(Drows(0)("_K3").ToString, 1, 10)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1)
+                Vat1.DataWys = CDate(Format(CDate(Mid(Drows(0)("_K3").ToString, 1, 10)), "yyyy-MM-01")).AddMonths(+1).AddDays(-1)
 
                 Vat1.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='przelew'")
 
 
                 Dim oVatElement As CDNRVAT.VATElement
                 oVatElement = Vat1.Elementy.AddNew()
-                ' Here _vat_rate is a fraction scaled to a percent, so 0.23 gives 23. Only the
-                ' first row's rate is used for the whole sum.
-                oVatElement.Stawka = CDbl(IIf(CStr(Drows(0)("_vat_rate") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Drows(0)("_vat_rate") & "").ToString.Replace(".", ",").Trim)) * 100
+                ' _K6 holds the rate as a percent, as in Dodaj_Vat. Only the first row's rate is
+                ' used for the whole sum.
+                oVatElement.Stawka = CDbl(IIf(CStr(Drows(0)("_K6") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Drows(0)("_K6") & "").ToString.Replace(".", ",").Trim))
                 oVatElement.Odliczenia = 1
                 oVatElement.RodzajZakupu = 4
                 oVatElement.Netto = pom_pbase

@@ -55,6 +55,20 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub Grupowanie_paragonow_laczy_wiersze_bez_NIP_w_jeden_zapis()
+        Okno.CheckBox_GrupujParagon.Checked = True
+        Try
+            Dim dane = Importuj("sales.xlsx")
+            Assert.Equal({"FV/002", "FV/003", "Paragony z 2026-01"}, dane.RejestryVat.Select(Function(v) v.Dokument).OrderBy(Function(d) d))
+            Dim paragony = Zapis(dane, "Paragony z 2026-01")
+            Assert.Equal(#1/31/2026#, paragony.DataZap)
+            Assert.Equal({"23|50|11,5"}, paragony.Elementy.Select(Function(e) e.Stawka & "|" & e.Netto & "|" & e.VAT))
+        Finally
+            Okno.CheckBox_GrupujParagon.Checked = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Bledny_NIP_daje_kontrahenta_nieokreslonego()
         Dim dane = Importuj("nip.xlsx")
         Assert.Single(dane.Kontrahenci)
