@@ -149,16 +149,16 @@ Module Module_OPT1
                                 ' If the lookup by NIP digits fails, it drops into the catch,
                                 ' which creates the customer. Single quotes are doubled to keep
                                 ' the filter valid.
-                                Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip='" & IIf(JK_Null(Row("_K7"), "").ToString.Trim() = "", "Paragon", pom_Nip_liczby).ToString.Replace(" ", "").Replace("-", "").Trim().Replace("'", "''") & "'")
+                                Kontrahent = JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip='" & pom_Nip_liczby.Trim().Replace("'", "''") & "'")
                             Catch ex As Exception
-                                Kontrahent = Dodaj_KNT(Row, Form1.RadioButton_Nieokreslony.Checked, Form1.pom_TYP_PLIKU <> "CSV", CStr(Row("_K4") & "").ToString.Trim.Trim(), _Nip, CStr(Row("_K9") & "").ToString(), "", "", CStr(Row("_K4") & "").ToString)
+                                Kontrahent = Dodaj_KNT(Row, Form1.RadioButton_Nieokreslony.Checked, Form1.pom_TYP_PLIKU <> "CSV", CStr(Row("_K4") & "").Trim, _Nip, CStr(Row("_K9") & ""), "", "", CStr(Row("_K4") & ""))
 
                             End Try
 
                         Else
                             ' Without a NIP, Kontrahent is not set for this row. The entry below
                             ' then takes PodID 1 and the name and address from the row.
-                            Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta (brak NIP-u): " & CStr(Row("_K9") & "").ToString.Trim() & "|Użyję kontrahenta: !NIEOKREŚLONY!")
+                            Form_Status_Dodaj_Opis("#PBłąd dodawania kontrahenta (brak NIP-u): " & CStr(Row("_K9") & "").Trim() & "|Użyję kontrahenta: !NIEOKREŚLONY!")
                         End If
 
                         _VATS = JK_OPT_Sesja.CreateObject("CDN.RejestryVat").AddNew
@@ -193,7 +193,7 @@ Module Module_OPT1
 
                             _VATS.PodID = 1
 
-                            Dim _pomNazwa As String = IIf(CStr(Row("_K9") & "").ToString.Trim <> "", CStr(Row("_K9") & "").ToString.Trim, CStr(Row("_K8") & "").ToString.Trim)
+                            Dim _pomNazwa As String = IIf(CStr(Row("_K9") & "").Trim <> "", CStr(Row("_K9") & "").Trim, CStr(Row("_K8") & "").Trim)
 
                             ' The name is split into three 50-character parts. Anything past 150
                             ' characters is dropped.
@@ -204,14 +204,14 @@ Module Module_OPT1
                             ' The first two letters of the document number serve as the country
                             ' code unless they are PL or the row is marked as export. The checks
                             ' that follow override Export, so the last one that matches wins.
-                            If Mid(_VATS.Dokument, 1, 2).ToUpper.Trim <> "PL" And CStr(Row("_k2").ToString.Trim.ToUpper) <> Qualification_Export.ToUpper Then
+                            If Mid(_VATS.Dokument, 1, 2).ToUpper.Trim <> "PL" And Row("_k2").ToString.Trim.ToUpper <> Qualification_Export.ToUpper Then
                                 _VATS.KntNumerNIP.NIPKraj = Mid(_VATS.Dokument, 1, 2).ToUpper.Trim
                                 _VATS.Export = 3
                             End If
-                            If CStr(Row("_k2").ToString.Trim.ToUpper) = Qualification_Export.ToUpper Then
+                            If Row("_k2").ToString.Trim.ToUpper = Qualification_Export.ToUpper Then
                                 _VATS.Export = 1
                             End If
-                            If CStr(Row("_k2").ToString.Trim.ToUpper) = Qualification_PL.ToUpper Then
+                            If Row("_k2").ToString.Trim.ToUpper = Qualification_PL.ToUpper Then
                                 _VATS.Export = 0
                             End If
 
@@ -219,8 +219,8 @@ Module Module_OPT1
 
                             ' The first 40 characters of the address go to Ulica and the next 80
                             ' go to Dodatkowe.
-                            _VATS.PodAdres.Ulica = Mid(CStr(Row("_K4") & "").ToString.Trim.Trim(), 1, 40)
-                            _VATS.PodAdres.Dodatkowe = Mid(CStr(Row("_K4") & "").ToString.Trim.Trim(), 41, 80)
+                            _VATS.PodAdres.Ulica = Mid(CStr(Row("_K4") & "").Trim, 1, 40)
+                            _VATS.PodAdres.Dodatkowe = Mid(CStr(Row("_K4") & "").Trim, 41, 80)
 
                         End If
 
@@ -230,21 +230,21 @@ Module Module_OPT1
 
                     ' Amounts are parsed by CDbl after dots are changed to commas, so a comma has
                     ' to be the current decimal separator. A row with net 0 adds no rate line.
-                    If CDbl(CStr(Row("_K10") & "").ToString.Replace(".", ",").Trim) <> 0 Then
+                    If CDbl(CStr(Row("_K10") & "").Replace(".", ",").Trim) <> 0 Then
                         Dim oVatElement As CDNRVAT.VATElement
                         oVatElement = _VATS.Elementy.AddNew()
                         oVatElement.Stawka = CDbl(JK_Null(Row("_K6"), "0").ToString)
                         oVatElement.Odliczenia = 1
                         oVatElement.RodzajZakupu = 1
-                        oVatElement.Netto = CDbl(CStr(Row("_K10") & "").ToString.Replace(".", ",").Trim)
-                        oVatElement.VAT = CDbl(CStr(Row("_K11") & "").ToString.Replace(".", ",").Trim)
+                        oVatElement.Netto = CDbl(CStr(Row("_K10") & "").Replace(".", ",").Trim)
+                        oVatElement.VAT = CDbl(CStr(Row("_K11") & "").Replace(".", ",").Trim)
                     End If
-                    If CDbl(CStr(Row("_K12") & "").ToString.Replace(".", ",").Trim) <> 0 Then
+                    If CDbl(CStr(Row("_K12") & "").Replace(".", ",").Trim) <> 0 Then
                         ' The transport base and VAT are the row's _K12 and _K13 multiplied by
                         ' _k1, rounded to 2 places. Every row overwrites them or resets them to 0,
                         ' so only the last row of a document decides the transport line.
-                        pom_Base = Math.Round(CDbl(CStr(Row("_K12") & "").ToString.Replace(".", ",").Trim) * CDbl(CStr(Row("_k1") & "").ToString.Replace(".", ",").Trim), 2, MidpointRounding.AwayFromZero)
-                        pom_VatValue = Math.Round(CDbl(CStr(Row("_K13") & "").ToString.Replace(".", ",").Trim) * CDbl(CStr(Row("_k1") & "").ToString.Replace(".", ",").Trim), 2, MidpointRounding.AwayFromZero)
+                        pom_Base = Math.Round(CDbl(CStr(Row("_K12") & "").Replace(".", ",").Trim) * CDbl(CStr(Row("_k1") & "").Replace(".", ",").Trim), 2, MidpointRounding.AwayFromZero)
+                        pom_VatValue = Math.Round(CDbl(CStr(Row("_K13") & "").Replace(".", ",").Trim) * CDbl(CStr(Row("_k1") & "").Replace(".", ",").Trim), 2, MidpointRounding.AwayFromZero)
                     Else
                         pom_Base = 0
                         pom_VatValue = 0
@@ -320,8 +320,8 @@ Module Module_OPT1
                 Form1.TSL_Status.Text = "(" & licznik & " z " & liczba & " ) Generuję zapisy VAT dla kontrahenta: " & IIf(JK_Null(Row("_K9"), "").ToString.Trim() = "", "Paragon", JK_Null(Row("_K9"), ""))
                 My.Application.DoEvents()
                 ' Empty net or VAT values count as 0. All selected rows are summed into one entry.
-                pom_pbase += CDbl(IIf(CStr(Row("_K10") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Row("_K10") & "").ToString.Replace(".", ",").Trim))
-                pom_vatvalue += CDbl(IIf(CStr(Row("_K11") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Row("_K11") & "").ToString.Replace(".", ",").Trim))
+                pom_pbase += CDbl(IIf(CStr(Row("_K10") & "").Replace(".", ",").Trim = "", 0, CStr(Row("_K10") & "").Replace(".", ",").Trim))
+                pom_vatvalue += CDbl(IIf(CStr(Row("_K11") & "").Replace(".", ",").Trim = "", 0, CStr(Row("_K11") & "").Replace(".", ",").Trim))
             Next
             Try
                 JK_OPT_Sesja = JK_OPT_Login.CreateSession
@@ -330,7 +330,7 @@ Module Module_OPT1
 
                 ' The customer and the name come from the first selected row. With no rows, this
                 ' fails and is logged by the catch below.
-                Dim Kontrahent As CDNHeal.Kontrahent = Dodaj_KNT(Nothing, False, Form1.pom_TYP_PLIKU <> "CSV", CStr(Drows(0)("_K4") & "").ToString.Trim.Trim(), "", CStr(IIf(CStr(Drows(0)("_K9") & "").ToString.Trim = "", CStr(Drows(0)("_K8") & "").ToString, CStr(Drows(0)("_K9") & "").ToString)), "", "", CStr(Drows(0)("_K4") & "").ToString())
+                Dim Kontrahent As CDNHeal.Kontrahent = Dodaj_KNT(Nothing, False, Form1.pom_TYP_PLIKU <> "CSV", CStr(Drows(0)("_K4") & "").Trim, "", CStr(IIf(CStr(Drows(0)("_K9") & "").Trim = "", CStr(Drows(0)("_K8") & ""), CStr(Drows(0)("_K9") & ""))), "", "", CStr(Drows(0)("_K4") & ""))
                 ' "Format(..., yyyy-MM-01)", then adding a month and subtracting a day, gives the
                 ' last day of the first row's month. The name therefore reads "Paragony z"
                 ' followed by that yyyy-MM.
@@ -362,7 +362,7 @@ Module Module_OPT1
                 oVatElement = Vat1.Elementy.AddNew()
                 ' _K6 holds the rate as a percent, as in Dodaj_Vat. Only the first row's rate is
                 ' used for the whole sum.
-                oVatElement.Stawka = CDbl(IIf(CStr(Drows(0)("_K6") & "").ToString.Replace(".", ",").Trim = "", 0, CStr(Drows(0)("_K6") & "").ToString.Replace(".", ",").Trim))
+                oVatElement.Stawka = CDbl(IIf(CStr(Drows(0)("_K6") & "").Replace(".", ",").Trim = "", 0, CStr(Drows(0)("_K6") & "").Replace(".", ",").Trim))
                 oVatElement.Odliczenia = 1
                 oVatElement.RodzajZakupu = 4
                 oVatElement.Netto = pom_pbase
