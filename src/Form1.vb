@@ -144,8 +144,6 @@ Public Class Form1
 
             Try
 
-                Dim ss = OpenFileDialog1.FileName
-
                 _DataTable = New DataTable
 
                 ' HDR=Yes makes the first sheet row the header, so the configured names k1 to k13
@@ -196,8 +194,6 @@ Public Class Form1
                     Adapter.Fill(_DataTable)
                     Adapter.Dispose()
                     Command.Dispose()
-                    Connection.Close()
-                    Connection.Dispose()
                 End Using
 
                 oo()

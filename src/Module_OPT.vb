@@ -67,7 +67,6 @@ Public Module Module_OPT
     Public Function Dodaj_KNT(ByVal pom_tab_TraNag_row1 As DataRow, ByVal _czy_Nieokreslony As Boolean, ByVal _czy_Dodatkowe As Boolean, ByVal _Dodatkowe As String, ByVal _NIP As String, ByVal _Nazwa As String, ByVal _KodPocztowy As String, ByVal _Miasto As String, ByVal _Ulica As String)
 
     Dim KNT_2 As CDNHeal.Kontrahent
-    KNT_2 = Type.GetType("CDNHeal.Kontrahent")
     If _czy_Nieokreslony = True Then
         Call Form_Status_Dodaj_Opis("#PUżyję kontrahenta: !NIEOKREŚLONY!", False, "", False, False)
         KNT_2 = Uzyj_KNT_Nieokreslony(pom_tab_TraNag_row1, _czy_Dodatkowe, _Dodatkowe, _NIP, _Nazwa, _KodPocztowy, _Miasto, _Ulica)
