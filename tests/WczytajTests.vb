@@ -5,7 +5,7 @@ Public Class WczytajTests
     <Fact>
     Public Sub Arkusz_daje_wiersz_na_dokument()
         Wczytaj("sales.xlsx")
-        Dim dokumenty = Module_OPT1._DataTable.Rows.Cast(Of DataRow).ToList
+        Dim dokumenty = Module_OPT_Vat._DataTable.Rows.Cast(Of DataRow).ToList
         Assert.Equal({"FV/003", "FV/002", "FV/001"}, dokumenty.Select(Function(r) r("_K5").ToString))
         ' Two rows of FV/003: the amounts summed, the shipping counted once.
         Assert.Equal(300.5, CDbl(dokumenty(0)("_K10")))
@@ -30,7 +30,7 @@ Public Class WczytajTests
     <Fact>
     Public Sub Wersja_demo_bierze_dziesiec_najwyzszych_numerow()
         Wczytaj("demo.xlsx")
-        Dim numery = Module_OPT1._DataTable.Rows.Cast(Of DataRow).Select(Function(r) r("_K5").ToString)
+        Dim numery = Module_OPT_Vat._DataTable.Rows.Cast(Of DataRow).Select(Function(r) r("_K5").ToString)
         Assert.Equal(Enumerable.Range(3, 10).Reverse.Select(Function(i) "FV/0" & i.ToString("00")), numery)
     End Sub
 

@@ -7,7 +7,7 @@ Imports JK_Bibliotekax_4.JK_Module_Optima.Administrator
 Imports JK_Bibliotekax_4.JK_Module_Optima.Optima
 Imports JK_Bibliotekax_4.JK_Progress
 
-Module Module_OPT1
+Module Module_OPT_Vat
 
     Public GenerujDokumenty_BLAD As Boolean = False
     Public Podmioty
